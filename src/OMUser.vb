@@ -1,0 +1,3 @@
+Public Class OMUser
+    Public Property UserKey As String
+End Class

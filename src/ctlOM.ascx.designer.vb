@@ -1,0 +1,2 @@
+Partial Public Class ctlOM
+End Class
