@@ -207,7 +207,7 @@ Partial Public Class _Default
         End If
 
         If Not isNotValid And Not IsNothing(omlogin) Then
-            If omlogin.Status = LoginStatus.OK Then
+            If omlogin.Status = OM.LoginStatus.OK Then
                 departmentName = department.DepartmentName
                 Dim userName = LCase(Email.Text)
                 Dim password = "LS_" & userName
@@ -230,7 +230,7 @@ Partial Public Class _Default
                     tempOmLogin = LSPro.ValidateUser(userName, password)
                     displayName = String.Format("{0} (Visitor)", Name.Text)
 
-                    If tempOmLogin.Status = LoginStatus.InvalidUser Then
+                    If tempOmLogin.Status = OM.LoginStatus.InvalidUser Then
                         '***** create new temp user *****'
                         Try
 
@@ -260,7 +260,7 @@ Partial Public Class _Default
 
                         If omlogin IsNot Nothing Then
                             '***** if temp user is invalid it can not send message *****'
-                            If omlogin.Status = LoginStatus.InvalidUser Then
+                            If omlogin.Status = OM.LoginStatus.InvalidUser Then
                                 err = AppendError("Temp user invalid")
                                 isNotValid = True
                             Else

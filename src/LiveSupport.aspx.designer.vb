@@ -11,7 +11,7 @@ Partial Public Class Setting_
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents OMHeader As Global.OM.ctlHeader
+    Protected WithEvents OMHeader As Global.LiveSupport.ctlHeader
 
     '''<summary>
     '''SupportScript control.
@@ -29,7 +29,7 @@ Partial Public Class Setting_
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents OMPoweredby As Global.OM.ctlPoweredby
+    Protected WithEvents OMPoweredby As Global.LiveSupport.ctlPoweredby
 
     '''<summary>
     '''ctlOMLabel control.
@@ -38,5 +38,5 @@ Partial Public Class Setting_
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents ctlOMLabel As Global.OM.ctlOM
+    Protected WithEvents ctlOMLabel As Global.LiveSupport.ctlOM
 End Class

@@ -30,7 +30,7 @@ Public Class Schduler
         Dim validUser = OM.LSPro.ValidateUser(Username, Password)
         Dim IsAdmin As Boolean = False
         If validUser IsNot Nothing Then
-            If validUser.Status = LoginStatus.Success Then
+            If validUser.Status = OM.LoginStatus.Success Then
                 IsAdmin = OM.LSPro.IsAdminUser(validUser.AccessToken)
                 If IsAdmin = False Then
                     IsAdmin = OM.LSPro.IsManagerUser(validUser.AccessToken)

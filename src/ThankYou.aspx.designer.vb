@@ -11,5 +11,5 @@ Partial Public Class ThankYou
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents OMPoweredby As Global.OM.ctlPoweredby
+    Protected WithEvents OMPoweredby As Global.LiveSupport.ctlPoweredby
 End Class

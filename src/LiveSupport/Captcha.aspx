@@ -1,0 +1,2 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="LiveSupport.Captcha" %>
+<form id="JpegImage" runat="server"></form>
