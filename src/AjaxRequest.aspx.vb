@@ -213,7 +213,7 @@ Public Class AjaxRequest
         End If
 
         If Not String.IsNullOrEmpty(DepartmentName) And Not hasError Then
-            If DepartmentName.Length > 100 Then
+            If DepartmentName.Length >= 100 Then
                 AppendError("Department name must be under 100 characters")
                 hasError = True
             End If

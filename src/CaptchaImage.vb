@@ -133,7 +133,8 @@ Public Class CaptchaImage
          New PointF(CSng(Me.random.Next(rect.Width)) / v, rect.Height - CSng(Me.random.Next(rect.Height)) / v), New PointF(rect.Width - CSng(Me.random.Next(rect.Width)) / v, rect.Height - CSng(Me.random.Next(rect.Height)) / v)}
         Dim matrix As New Matrix
         matrix.Translate(0.0F, 0.0F)
-        path.Warp(points, rect, matrix, WarpMode.Perspective, 0.0F)
+        ' Mono's libgdiplus has no Warp and leaves only four points of the path: there the text is drawn unwarped
+        If Type.GetType("Mono.Runtime") Is Nothing Then path.Warp(points, rect, matrix, WarpMode.Perspective, 0.0F)
         ' Draw the text.
         hatchBrush = New HatchBrush(HatchStyle.LargeConfetti, Color.LightGray, Color.DarkGray)
         g.FillPath(hatchBrush, path)

@@ -18,7 +18,7 @@ Public Class LiveSupport
             ImageFile = "online.png"
         End If
         ms = New MemoryStream()
-        bitMap = New Bitmap(Path.Combine(Server.MapPath("."), String.Format("images\{0}", ImageFile)))
+        bitMap = New Bitmap(Path.Combine(Server.MapPath("."), String.Format("images/{0}", ImageFile)))
         Response.ContentType = "image/png"
         bitMap.Save(ms, Imaging.ImageFormat.Png)
         ms.WriteTo(Response.OutputStream)
