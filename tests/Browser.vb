@@ -21,6 +21,12 @@ Public Class Browser
         Return Send(New HttpRequestMessage(HttpMethod.Get, url)).Content.ReadAsStringAsync().Result
     End Function
 
+    Public Function GetBytes(url As String, ByRef contentType As String) As Byte()
+        Dim response = Send(New HttpRequestMessage(HttpMethod.Get, url))
+        contentType = response.Content.Headers.ContentType.MediaType
+        Return response.Content.ReadAsByteArrayAsync().Result
+    End Function
+
     ''' <summary>Posts the fields, given as name, value, name, value...</summary>
     Public Function Post(url As String, ParamArray fields() As String) As String
         Dim pairs As New List(Of KeyValuePair(Of String, String))
