@@ -11,7 +11,7 @@
 <body>
     <ls:Header ID="OMHeader" runat="server" />
     <input type="hidden" id="Question" runat="server" />
-    <div id="transcript"></div>
+    <div id="transcript" style="white-space:pre-line"></div>
     <div id="chat" style="display:none">
         <form id="sendForm">
             <input type="text" id="message" size="50" autocomplete="off" />

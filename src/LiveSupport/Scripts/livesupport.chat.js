@@ -7,6 +7,7 @@ var _LSCHAT = {
     supportUsers: [],
     operator: null,
     ended: false,
+    queue: null,
 
     addSupportUser: function (userKey, departmentId) {
         this.supportUsers.push({ UserKey: userKey, DepartmentID: departmentId });
@@ -19,8 +20,11 @@ var _LSCHAT = {
         });
     },
 
+    // posts to Service.aspx one after another, so that the operator gets the messages in order
     service: function (type, data) {
-        return $.post('Service.aspx?type=' + type, $.extend({ sessionkey: this.EncKey }, data));
+        var post = $.post.bind($, 'Service.aspx?type=' + type, $.extend({ sessionkey: this.EncKey }, data));
+        this.queue = $.when(this.queue).then(post, post);
+        return this.queue;
     },
 
     show: function (line) {
