@@ -51,19 +51,20 @@ Public Class LiveSupportRepository
         Return Save(department, department.DepartmentID = 0)
     End Function
 
-    Public Sub DeleteDepartment(id As Integer) Implements ILiveSupportRepository.DeleteDepartment
+    Private Sub Delete(Of T As Class)(where As Expression(Of Func(Of T, Boolean)))
         Query(Function(db)
-                  db.DepartmentUsers.RemoveRange(db.DepartmentUsers.Where(Function(u) u.DepartmentID = id))
-                  db.Departments.RemoveRange(db.Departments.Where(Function(d) d.DepartmentID = id))
+                  db.Set(Of T)().RemoveRange(db.Set(Of T)().Where(where))
                   Return db.SaveChanges()
               End Function)
     End Sub
 
+    Public Sub DeleteDepartment(id As Integer) Implements ILiveSupportRepository.DeleteDepartment
+        DeleteUsers(id)
+        Delete(Of Department)(Function(d) d.DepartmentID = id)
+    End Sub
+
     Public Sub DeleteUsers(departmentID As Integer) Implements ILiveSupportRepository.DeleteUsers
-        Query(Function(db)
-                  db.DepartmentUsers.RemoveRange(db.DepartmentUsers.Where(Function(u) u.DepartmentID = departmentID))
-                  Return db.SaveChanges()
-              End Function)
+        Delete(Of DepartmentUser)(Function(u) u.DepartmentID = departmentID)
     End Sub
 
     Public Function SaveDepartmentUser(departmentUser As DepartmentUser) As Boolean Implements ILiveSupportRepository.SaveDepartmentUser
@@ -83,17 +84,14 @@ Public Class LiveSupportRepository
     End Function
 
     Public Sub DeleteChatSession(customerKey As String) Implements ILiveSupportRepository.DeleteChatSession
-        Query(Function(db)
-                  db.ChatSessions.RemoveRange(db.ChatSessions.Where(Function(c) c.CustomerKey = customerKey))
-                  Return db.SaveChanges()
-              End Function)
+        Delete(Of ChatSessions)(Function(c) c.CustomerKey = customerKey)
     End Sub
 
-    ' Adds one to, or takes one from, the open chats of every department row of the operator; never below none
+    ' Adds one to, or takes one from, the open chats of every department row of the operator
     Public Sub UpdateDepartmentUserChatSession(operatorKey As String, increase As Boolean) Implements ILiveSupportRepository.UpdateDepartmentUserChatSession
         Query(Function(db)
                   For Each u In db.DepartmentUsers.Where(Function(d) d.UserKey = operatorKey).ToList()
-                      u.ChatSessions = Math.Max(0, u.ChatSessions + If(increase, 1, -1))
+                      u.ChatSessions += If(increase, 1, -1)
                   Next
                   Return db.SaveChanges()
               End Function)

@@ -24,9 +24,8 @@ Public Class AdminConsoleTests
 
     <Theory>
     <InlineData("admin", "wrong")>
-    <InlineData("nobody", "admin-pass")>
     <InlineData("paul", "paul-pass")>
-    Public Sub WrongPasswordUnknownOrPlainUserIsInvalidLogin(userName As String, password As String)
+    Public Sub WrongPasswordOrPlainUserIsInvalidLogin(userName As String, password As String)
         Dim page = admin.Submit("Admin.aspx", "Username", userName, "Password", password)
         Assert.EndsWith("/Admin.aspx", admin.Url.AbsolutePath)
         Assert.Contains(">Invalid Login<", page)

@@ -84,18 +84,20 @@ Public Class LSPro
         Return Connected(Function(root) UserOf(root, token).@Role = "Manager")
     End Function
 
-    Public Shared Function GetOnlineUsers(token As String) As User()
+    ' Reads the state with a valid token only
+    Private Shared Function Read(Of T)(token As String, work As Func(Of XElement, T)) As T
         Return Connected(Function(root)
                              UserOf(root, token)
-                             Return root.Elements("User").Where(Function(x) x.@Online = "true").Select(AddressOf ToUser).ToArray()
+                             Return work(root)
                          End Function)
     End Function
 
+    Public Shared Function GetOnlineUsers(token As String) As User()
+        Return Read(token, Function(root) root.Elements("User").Where(Function(x) x.@Online = "true").Select(AddressOf ToUser).ToArray())
+    End Function
+
     Public Shared Function GetAllUsers(token As String) As User()
-        Return Connected(Function(root)
-                             UserOf(root, token)
-                             Return root.Elements("User").Select(AddressOf ToUser).ToArray()
-                         End Function)
+        Return Read(token, Function(root) root.Elements("User").Select(AddressOf ToUser).ToArray())
     End Function
 
     Public Shared Function GetUser(token As String, userKey As String) As User
@@ -103,10 +105,7 @@ Public Class LSPro
     End Function
 
     Public Shared Function GetAllGroups(token As String) As Group()
-        Return Connected(Function(root)
-                             UserOf(root, token)
-                             Return root.Elements("Group").Select(AddressOf ToGroup).ToArray()
-                         End Function)
+        Return Read(token, Function(root) root.Elements("Group").Select(AddressOf ToGroup).ToArray())
     End Function
 
     Public Shared Function GetGroup(token As String, groupKey As String) As Group
@@ -114,10 +113,7 @@ Public Class LSPro
     End Function
 
     Public Shared Function GetCompanyName(token As String) As String
-        Return Connected(Function(root)
-                             UserOf(root, token)
-                             Return root.@CompanyName
-                         End Function)
+        Return Read(token, Function(root) root.@CompanyName)
     End Function
 
     Public Shared Sub CreateUser(token As String, userName As String, password As String, email As String, isAdmin As Boolean,
