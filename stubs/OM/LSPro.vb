@@ -4,25 +4,27 @@
 Public Class LSPro
     Private Shared ReadOnly Gate As New Object()
 
-    ' Runs work on the state under the lock; Nothing when the file is not there.
-    Private Shared Function Use(Of T)(work As Func(Of XElement, T), Optional save As Boolean = False) As T
+    ' Runs work on the state under the lock and writes it back when it changed; Nothing when the file is not there.
+    Private Shared Function Use(Of T)(work As Func(Of XElement, T)) As T
         SyncLock Gate
             Dim file = ConfigurationManager.AppSettings("OM.DataFile")
             If file.StartsWith("~") Then file = HostingEnvironment.MapPath(file)
             If Not IO.File.Exists(file) Then Return Nothing
             Dim doc = XDocument.Load(file)
+            Dim changed = False
+            AddHandler doc.Changed, Sub() changed = True
             Dim result = work(doc.Root)
-            If save Then doc.Save(file)
+            If changed Then doc.Save(file)
             Return result
         End SyncLock
     End Function
 
-    Private Shared Function Connected(Of T)(work As Func(Of XElement, T), Optional save As Boolean = False) As T
+    Private Shared Function Connected(Of T)(work As Func(Of XElement, T)) As T
         Dim done = False
         Dim result = Use(Function(root)
                              done = True
                              Return work(root)
-                         End Function, save)
+                         End Function)
         If Not done Then Throw New InvalidOperationException("The messaging server is not reachable")
         Return result
     End Function
@@ -55,7 +57,7 @@ Public Class LSPro
                        If String.IsNullOrEmpty(u.@Token) Then u.@Token = Guid.NewGuid().ToString("N")
                        If online Then u.@Online = "true"
                        Return New OMLogin With {.Status = LoginStatus.Success, .AccessToken = u.@Token, .UserKey = u.@UserKey, .DisplayName = u.@DisplayName}
-                   End Function, True)
+                   End Function)
     End Function
 
     Public Shared Function ValidateUser(userName As String, password As String) As OMLogin
@@ -73,7 +75,7 @@ Public Class LSPro
                           u.@Online = "false"
                       Next
                       Return True
-                  End Function, True)
+                  End Function)
     End Sub
 
     Public Shared Function IsAdminUser(token As String) As Boolean
@@ -128,7 +130,7 @@ Public Class LSPro
                           New XAttribute("DisplayName", If(displayName, "")), New XAttribute("GroupName", If(groupName, "")), New XAttribute("Phone", If(phone, "")),
                           New XAttribute("CreatedDate", Now), New XAttribute("Online", "false")))
                       Return True
-                  End Function, True)
+                  End Function)
     End Sub
 
     Public Shared Sub UpdateUser(token As String, userKey As String, user As User)
@@ -142,7 +144,7 @@ Public Class LSPro
                       u.@GroupName = user.GroupName
                       u.@Phone = user.Phone
                       Return True
-                  End Function, True)
+                  End Function)
     End Sub
 
     ' Deletes the user, and with it the user's session
@@ -151,7 +153,7 @@ Public Class LSPro
                       ManagerOf(root, token)
                       root.Elements("User").Where(Function(x) x.@UserKey = userKey).Remove()
                       Return True
-                  End Function, True)
+                  End Function)
     End Sub
 
     Public Shared Sub SendMessage(token As String, mode As Commands.LS_MODE, toUser As String, message As String,
@@ -160,7 +162,7 @@ Public Class LSPro
                       root.Add(New XElement("Message", New XAttribute("From", UserOf(root, token).@UserKey), New XAttribute("To", If(toUser, "")),
                           New XAttribute("Mode", mode.ToString()), New XAttribute("Time", Now), If(message, "")))
                       Return True
-                  End Function, True)
+                  End Function)
     End Sub
 
     Public Shared Sub SendMessage(token As String, mode As Commands.LS_MODE, text As String)
