@@ -78,6 +78,7 @@ Public Class Service
     Private Sub Logout()
         Dim sessionKey As String = CType(Request("sessionkey"), String)
         Dim userKey As String = CType(Request("userkey"), String)
+        Dim ownUserKey As String = OM.LSPro.GetUserKey(sessionKey)
         Session.Abandon()
         OM.LSPro.Logout(sessionKey)
         Dim Username = GetSetting("AuthenticationUserName")
@@ -96,7 +97,7 @@ Public Class Service
                 CheckAuthentication = False
             End If
         End If
-        If String.IsNullOrEmpty(adminSessionKey) = False Then
+        If String.IsNullOrEmpty(adminSessionKey) = False AndAlso String.IsNullOrEmpty(ownUserKey) = False AndAlso ownUserKey = userKey Then
             OM.LSPro.DeleteUser(adminSessionKey, userKey)
             LiveSupportRepository.DeleteChatSession(userKey)
             Call SaveChatSessionCount(False)

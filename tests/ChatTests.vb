@@ -75,6 +75,9 @@ Public Class ChatTests
     Public Sub LogoutDeletesVisitorAndChatSessionsAndLowersCount()
         visitor.Post("Service.aspx?type=202", "sessionkey", token, "touser", "usr-olga")
         SendChat(token, "usr-vera", "Bye soon")
+        ' a logout without the visitor's own session key leaves the account
+        visitor.Post("Service.aspx?type=10", "userkey", "usr-vera", "touser", "usr-olga")
+        Assert.Contains(site.Server().Elements("User"), Function(u) u.@UserKey = "usr-vera")
         Assert.Equal("true", visitor.Post("Service.aspx?type=10", "sessionkey", token, "userkey", "usr-vera", "touser", "usr-olga"))
         Assert.DoesNotContain(site.Server().Elements("User"), Function(u) u.@UserKey = "usr-vera")
         Assert.Equal("", site.Sql("SELECT CustomerKey FROM ChatSessions;"))

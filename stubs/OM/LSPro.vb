@@ -29,8 +29,13 @@ Public Class LSPro
         Return result
     End Function
 
+    ' The users signed in with the token: none for an empty one
+    Private Shared Function SignedIn(root As XElement, token As String) As IEnumerable(Of XElement)
+        Return root.Elements("User").Where(Function(x) Not String.IsNullOrEmpty(token) AndAlso CStr(x.@Token) = token)
+    End Function
+
     Private Shared Function UserOf(root As XElement, token As String) As XElement
-        Dim u = root.Elements("User").FirstOrDefault(Function(x) Not String.IsNullOrEmpty(token) AndAlso CStr(x.@Token) = token)
+        Dim u = SignedIn(root, token).FirstOrDefault()
         If u Is Nothing Then Throw New UnauthorizedAccessException("Invalid access token")
         Return u
     End Function
@@ -70,13 +75,18 @@ Public Class LSPro
 
     Public Shared Sub Logout(token As String)
         Connected(Function(root)
-                      For Each u In root.Elements("User").Where(Function(x) CStr(x.@Token) = token)
+                      For Each u In SignedIn(root, token)
                           u.@Token = Nothing
                           u.@Online = "false"
                       Next
                       Return True
                   End Function)
     End Sub
+
+    ' The key of the user signed in with the token; Nothing when no one is
+    Public Shared Function GetUserKey(token As String) As String
+        Return Connected(Function(root) SignedIn(root, token).Select(Function(x) x.@UserKey).FirstOrDefault())
+    End Function
 
     Public Shared Function IsAdminUser(token As String) As Boolean
         Return Connected(Function(root) UserOf(root, token).@Role = "Admin")
