@@ -42,7 +42,7 @@ Partial Public Class _Default
 
 
     Protected Sub CheckCaptcha(ByVal sender As Object, ByVal e As ServerValidateEventArgs)
-        If e.Value.Equals(Session("CaptchaImageText").ToString()) Then
+        If e.Value.Equals(Convert.ToString(Session("CaptchaImageText"))) Then
             e.IsValid = True
             Return
         End If
@@ -210,10 +210,13 @@ Partial Public Class _Default
             If omlogin.Status = OM.LoginStatus.OK Then
                 departmentName = department.DepartmentName
                 Dim userName = LCase(Email.Text)
-                Dim password = "LS_" & userName
+                Dim key(15) As Byte
+                Using random As RandomNumberGenerator = RandomNumberGenerator.Create()
+                    random.GetBytes(key)
+                End Using
+                Dim password = "LS_" & Convert.ToBase64String(key)
                 Dim phoneNo = Phone.Text
                 Dim displayName = String.Empty
-                Dim tempOmLogin As OMLogin = Nothing
                 Dim omuser As User = Nothing
                 Dim liveUserGroupNameKey As String = GetSetting(SettingNames.LiveUserGroupKey)
                 'get allowed group
@@ -227,10 +230,11 @@ Partial Public Class _Default
                 '***** check temp user *****'
                 If Not isNotValid Then
                     '***** get temp user *****'
-                    tempOmLogin = LSPro.ValidateUser(userName, password)
+                    omuser = (From u As User In LSPro.GetAllUsers(omlogin.AccessToken) _
+                              Where u.GroupName = liveUserGroup.GroupName AndAlso LCase(u.UserName) = userName).FirstOrDefault
                     displayName = String.Format("{0} (Visitor)", Name.Text)
 
-                    If tempOmLogin.Status = OM.LoginStatus.InvalidUser Then
+                    If omuser Is Nothing Then
                         '***** create new temp user *****'
                         Try
 
@@ -241,7 +245,6 @@ Partial Public Class _Default
                         End Try
                     Else
                         '***** update temp user *****'
-                        omuser = LSPro.GetUser(omlogin.AccessToken, tempOmLogin.UserKey)
                         omuser.UserName = userName
                         omuser.Password = password
                         omuser.Email = Email.Text
@@ -291,7 +294,7 @@ Partial Public Class _Default
                         End If
                         sb.AppendFormat("Question: {0}", Question.Text)
 
-                        SendOffLineMessage(departmentName, tempUserSessionKey, sb.ToString(), isNotValid)
+                        SendOffLineMessage(departmentName, tempUserSessionKey, sb.ToString(), isNotValid, err)
 
                         If Not isNotValid Then
                             RedirectChat(departmentName, omlogin.UserKey, Name.Text, sb.ToString(), tempUserSessionKey)
@@ -306,7 +309,7 @@ Partial Public Class _Default
     End Sub
 
 
-    Private Sub SendOffLineMessage(ByVal departmentName As String, ByVal sessionKey As String, ByVal message As String, ByRef isNotValid As Boolean)
+    Private Sub SendOffLineMessage(ByVal departmentName As String, ByVal sessionKey As String, ByVal message As String, ByRef isNotValid As Boolean, ByRef err As String)
         Try
             Dim departments = LiveSupportRepository.GetDepartmentList()
             Dim onlineUsers = GetOnlineUsers(sessionKey)
@@ -361,6 +364,8 @@ Partial Public Class _Default
 
         Catch ex As Exception
             AppendLog("Error SendOffLineMessage: " & ex.Message)
+            err &= AppendError(ex.Message)
+            isNotValid = True
         End Try
 
     End Sub
