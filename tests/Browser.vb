@@ -39,7 +39,11 @@ Public Class Browser
 
     ''' <summary>Opens the page and submits its form with the fields filled in</summary>
     Public Function Submit(url As String, ParamArray fields() As String) As String
-        Dim page = GetPage(url)
+        Return SubmitForm(GetPage(url), fields)
+    End Function
+
+    ''' <summary>Submits the form of a page, got by this browser or another, with the fields filled in</summary>
+    Public Function SubmitForm(page As String, ParamArray fields() As String) As String
         Dim hidden = Regex.Matches(page, "<input type=""hidden"" name=""(__\w+)"" id=""\w+"" value=""([^""]*)""").Cast(Of Match)().
             SelectMany(Function(m) {m.Groups(1).Value, WebUtility.HtmlDecode(m.Groups(2).Value)})
         Dim action = WebUtility.HtmlDecode(Regex.Match(page, "<form method=""post"" action=""([^""]*)""").Groups(1).Value)

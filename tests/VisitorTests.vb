@@ -48,8 +48,11 @@ Public Class VisitorTests
     <Fact>
     Public Sub CaptchaIsJpegImage()
         admin.SetUpSales()
-        visitor.GetPage("Default.aspx")
         Dim contentType As String = Nothing
+        ' also before the form has set a code, as after the session has ended
+        visitor.GetBytes("Captcha.aspx", contentType)
+        Assert.Equal("image/jpeg", contentType)
+        visitor.GetPage("Default.aspx")
         Dim image = visitor.GetBytes("Captcha.aspx", contentType)
         Assert.Equal("image/jpeg", contentType)
         Assert.Equal({&HFF, &HD8}, image.Take(2).Select(Function(b) CInt(b)))
@@ -58,9 +61,11 @@ Public Class VisitorTests
     <Fact>
     Public Sub WrongCaptchaMakesNoVisitorAccount()
         Dim id = admin.SetUpSales()
-        Dim page = visitor.Submit("Default.aspx", "Name", "Vera", "Email", "vera@example.com", "Phone", "", "ddlDepartment", id.ToString(),
-                                  "Question", "Do you ship abroad?", "txtCaptchaCode", "wrong", "SessionKey", "")
-        Assert.Contains("The code does not match", page)
+        Dim fields = {"Name", "Vera", "Email", "vera@example.com", "Phone", "", "ddlDepartment", id.ToString(),
+                      "Question", "Do you ship abroad?", "txtCaptchaCode", "wrong", "SessionKey", ""}
+        Assert.Contains("The code does not match", visitor.Submit("Default.aspx", fields))
+        ' the form sent after its session has ended
+        Assert.Contains("The code does not match", New Browser(site).SubmitForm(visitor.GetPage("Default.aspx"), fields))
         Assert.DoesNotContain(site.Server().Elements("User"), Function(u) u.@UserName = "vera@example.com")
     End Sub
 
