@@ -32,7 +32,7 @@ Partial Public Class Setting_
         For Each m As Match In matches
             domain = m.Groups("Domain").Value.TrimEnd("/"c)
         Next
-        scriptUrl = String.Format("http://{0}:{1}/LiveSupport", domain, port)
+        scriptUrl = String.Format("{0}://{1}:{2}/LiveSupport", Request.Url.Scheme, domain, port)
         SupportScript.Value = CStr(GetScript(scriptUrl))
     End Sub
 
