@@ -151,12 +151,12 @@ Public Class AjaxRequest
 
     Private Function GetOnlineUsers(ByVal sessionKey As String) As List(Of OMUser)
 
-        Dim lstUser As List(Of OMUser) = Nothing
+        Dim lstUser As List(Of OMUser) = New List(Of OMUser)
 
         Try
             lstUser = (From u As User In LSPro.GetOnlineUsers(sessionKey) Select New OMUser With {.UserKey = u.UserKey}).ToList()
         Catch ex As Exception
-
+            WriteLog(String.Format("*** Error on GetOnlineUsers: {0}", ex.Message))
         End Try
         Return lstUser
     End Function

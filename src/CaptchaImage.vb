@@ -93,7 +93,7 @@ Public Class CaptchaImage
     Private Sub SetFamilyName(ByVal familyName As String)
         Try
             ' Set the font family.
-            Dim font As New Font(Me.familyName, 12.0F)
+            Dim font As New Font(familyName, 12.0F)
             Me.familyName = familyName
             font.Dispose()
         Catch
@@ -115,10 +115,11 @@ Public Class CaptchaImage
         g.FillRectangle(hatchBrush, rect)
         Dim size As SizeF
         Dim fontSize As Single = rect.Height + 1
-        Dim font As Font
+        Dim font As Font = Nothing
         ' Adjust the font size until the text fits within the image.
         Do
             fontSize = fontSize - 1
+            If font IsNot Nothing Then font.Dispose()
             font = New Font(Me.familyName, fontSize, FontStyle.Bold)
             size = g.MeasureString(Me.m_text, font)
         Loop While size.Width > rect.Width
@@ -136,6 +137,7 @@ Public Class CaptchaImage
         ' Mono's libgdiplus has no Warp and leaves only four points of the path: there the text is drawn unwarped
         If Type.GetType("Mono.Runtime") Is Nothing Then path.Warp(points, rect, matrix, WarpMode.Perspective, 0.0F)
         ' Draw the text.
+        hatchBrush.Dispose()
         hatchBrush = New HatchBrush(HatchStyle.LargeConfetti, Color.LightGray, Color.DarkGray)
         g.FillPath(hatchBrush, path)
         ' Add some random noise.
@@ -151,6 +153,9 @@ Public Class CaptchaImage
         ' Clean up.
         font.Dispose()
         hatchBrush.Dispose()
+        format.Dispose()
+        path.Dispose()
+        matrix.Dispose()
         g.Dispose()
         ' Set the image.
         Me.m_image = bitmap

@@ -22,6 +22,8 @@ Public Class LiveSupport
         Response.ContentType = "image/png"
         bitMap.Save(ms, Imaging.ImageFormat.Png)
         ms.WriteTo(Response.OutputStream)
+        bitMap.Dispose()
+        ms.Dispose()
     End Sub
     ''' <summary>
     ''' Will verify if there's in some operator online
@@ -89,7 +91,7 @@ Public Class LiveSupport
     ''' <param name="sessionKey">The session key to do the logged in process</param>
     ''' <returns>Online users list</returns>
     Private Function GetOnlineUsers(ByVal sessionKey As String) As List(Of OMUser)
-        Dim LiveUsers As List(Of OMUser) = Nothing
+        Dim LiveUsers As List(Of OMUser) = New List(Of OMUser)
         Try
             Dim list = OM.LSPro.GetOnlineUsers(sessionKey)
             LiveUsers = (From u In list
@@ -97,7 +99,7 @@ Public Class LiveSupport
                 .UserKey = u.UserKey
             }).ToList()
         Catch ex As Exception
-
+            ModCommon.WriteLog(String.Format("*** Error on GetOnlineUsers: {0}", ex.Message))
         End Try
         Return LiveUsers
     End Function

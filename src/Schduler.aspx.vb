@@ -72,12 +72,13 @@ Public Class Schduler
                             End If
                         End If
                     Catch ex As Exception
-
+                        errMessage &= AppendError(ex.Message)
+                        HaveErrors = True
                     End Try
                 Next
             End If
         End If
-        Response.Write("Done")
+        Response.Write(If(HaveErrors, errMessage, "Done"))
         Response.End()
 
     End Sub
