@@ -2,7 +2,7 @@ Public Class Captcha
     Inherits System.Web.UI.Page
 
     Protected Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim ci As New CaptchaImage(Convert.ToString(Session("CaptchaImageText")), 200, 50, "Zenvotia")
+        Dim ci As New CaptchaImage(Convert.ToString(Session("CaptchaImageText")), 200, 50, "DejaVu Sans")
 
         ' Change the response headers to output a JPEG image.
         Me.Response.Clear()
