@@ -55,7 +55,7 @@ Public Class Schduler
                 If LiveGroup IsNot Nothing Then
                     GroupDepartment = LiveGroup.GroupName
                 End If
-                Dim CreateAt As DateTime = DateAdd(DateInterval.Day, CDbl(-1), Now)
+                Dim CreateAt As DateTime = DateAdd(DateInterval.Day, -1, Now)
                 Dim rs = (From u As OM.User In ExpiredUsers
                                 Where u.GroupName = GroupDepartment And u.CreatedDate <= CreateAt).ToArray
                 For Each u In rs

@@ -56,28 +56,28 @@ Public Class Service
         Return value
     End Function
     Private Sub SendStatus(ByVal type As LS_MODE)
-        Dim sessionKey As String = CType(Request("sessionkey"), String)
+        Dim sessionKey As String = Request("sessionkey")
         Dim fromUser As String
-        fromUser = CType(Request("from"), String)
+        fromUser = Request("from")
         Dim statusUser As String
-        statusUser = CType(Request("status"), String)
+        statusUser = Request("status")
         OM.LSPro.SendMessage(sessionKey, type, statusUser)
     End Sub
 
     Private Sub SendNoOperation()
-        Dim sessionKey As String = CType(Request("sessionkey"), String)
+        Dim sessionKey As String = Request("sessionkey")
         OM.LSPro.SendMessage(sessionKey, OM.Commands.LS_MODE.NoOperation, String.Empty)
     End Sub
     Private Sub SendBuzz(ByVal type As OM.Commands.LS_MODE)
         Dim toUser As String
-        toUser = CType(Request("touser"), String)
-        Dim sessionKey As String = CType(Request("sessionkey"), String)
+        toUser = Request("touser")
+        Dim sessionKey As String = Request("sessionkey")
         If String.IsNullOrEmpty(toUser) Then Return
         OM.LSPro.SendMessage(sessionKey, type, toUser, String.Empty)
     End Sub
     Private Sub Logout()
-        Dim sessionKey As String = CType(Request("sessionkey"), String)
-        Dim userKey As String = CType(Request("userkey"), String)
+        Dim sessionKey As String = Request("sessionkey")
+        Dim userKey As String = Request("userkey")
         Dim ownUserKey As String = OM.LSPro.GetUserKey(sessionKey)
         Session.Abandon()
         OM.LSPro.Logout(sessionKey)
@@ -105,7 +105,7 @@ Public Class Service
         Me.WriteContent("true")
     End Sub
     Private Sub GetOnlineUsers()
-        Dim sessionKey As String = CType(Request("sessionkey"), String)
+        Dim sessionKey As String = Request("sessionkey")
         Dim onlines = OM.LSPro.GetOnlineUsers(sessionKey)
         Me.WriteContent(Me.JsonSerialize(onlines))
     End Sub

@@ -33,7 +33,7 @@ Partial Public Class Setting_
             domain = m.Groups("Domain").Value.TrimEnd("/"c)
         Next
         scriptUrl = String.Format("{0}://{1}:{2}/LiveSupport", Request.Url.Scheme, domain, port)
-        SupportScript.Value = CStr(GetScript(scriptUrl))
+        SupportScript.Value = GetScript(scriptUrl)
     End Sub
 
     ''' <summary>
@@ -41,7 +41,7 @@ Partial Public Class Setting_
     ''' </summary>
     ''' <param name="url">The base url of the live support plugin</param>
     ''' <returns>The HTML snippet</returns>
-    Private Function GetScript(ByVal url As String) As Object
+    Private Function GetScript(ByVal url As String) As String
         Dim sb As New StringBuilder()
         With sb
             .AppendFormat("<script src='{0}/Scripts/om.livesupport.js' type='text/javascript'></script>", url).Append(vbCrLf)
