@@ -8,13 +8,13 @@ Public Class Service
 
     Public Enum LS_MODE As UShort
         Chat = 0
-        Logout = &HA
-        Buzz = &HF
-        OnlineUsers = &H66
-        NoOperation = &H10
-        ChangeStatus = &HB
-        ChatSession = &HC9
-        ChatSessionCnt = &HCA
+        Logout = 10
+        Buzz = 15
+        OnlineUsers = 102
+        NoOperation = 16
+        ChangeStatus = 11
+        ChatSession = 201
+        ChatSessionCnt = 202
     End Enum
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         If String.IsNullOrEmpty(Request("type")) Then

@@ -41,8 +41,8 @@ End Class
 Namespace Commands
     Public Enum LS_MODE As UShort
         Chat = 0
-        ChangeStatus = &HB
-        Buzz = &HF
-        NoOperation = &H10
+        ChangeStatus = 11
+        Buzz = 15
+        NoOperation = 16
     End Enum
 End Namespace
