@@ -91,7 +91,7 @@ Public Class AjaxRequest
         Try
             '' We only Check That Is There Any Support User Is Online Not
             '' Because The Administrator Account Credential Setting Not Define
-            Dim strUserKeys As String = String.Empty
+            Dim operatorKey As String = String.Empty
             Dim departmentList As List(Of LiveSupportEntity.Department) = LiveSupportRepository.GetDepartmentList()
 
             Dim AuthenticationUserName As String = GetSetting("AuthenticationUserName")
@@ -115,14 +115,14 @@ Public Class AjaxRequest
             Dim onlineUsers As List(Of OMUser) = GetOnlineUsers(sessionKey)
             Dim onlineCount As Integer
 
-            strUserKeys = String.Empty
+            operatorKey = String.Empty
 
             For Each department As LiveSupportEntity.Department In departmentList
                 For Each departmentUser As LiveSupportEntity.DepartmentUser In department.DepartmentUsers
 
-                    strUserKeys = departmentUser.UserKey
+                    operatorKey = departmentUser.UserKey
                     Dim user As OMUser = (From o As OMUser In onlineUsers
-                         Where (IIf(o.UserKey Is Nothing, "", o.UserKey)) = strUserKeys).FirstOrDefault
+                         Where (IIf(o.UserKey Is Nothing, "", o.UserKey)) = operatorKey).FirstOrDefault
 
                     If user IsNot Nothing Then
                         onlineCount += 1
@@ -284,12 +284,12 @@ Public Class AjaxRequest
             End If
         End If
 
-        Dim displayNme As String = String.Empty
+        Dim displayName As String = String.Empty
 
         If Not hasError Then
             Dim user As User = LSPro.GetUser(_SessionKey, userkey)
             If user IsNot Nothing Then
-                displayNme = user.DisplayName
+                displayName = user.DisplayName
             Else
                 AppendError("User does not exist")
                 hasError = True
@@ -302,7 +302,7 @@ Public Class AjaxRequest
             Dim DepartmentUser As New LiveSupportEntity.DepartmentUser
             DepartmentUser.CreatedUserKey = _UserKey
             DepartmentUser.UserKey = userkey
-            DepartmentUser.DisplayName = displayNme
+            DepartmentUser.DisplayName = displayName
             DepartmentUser.DepartmentID = departmentID
             DepartmentUser.LastUpdatedUserKey = _UserKey
             DepartmentUser.LastUpdatedDate = Now()

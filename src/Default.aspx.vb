@@ -52,25 +52,25 @@ Partial Public Class _Default
     End Sub
 
     Private Sub CheckSettings()
-        Dim departmentName = GetSetting(SettingNames.LiveUserGroupKey)
+        Dim liveUserGroupKey = GetSetting(SettingNames.LiveUserGroupKey)
         Dim authenticationUserName = GetSetting(SettingNames.AuthenticationUserName)
         Dim authenticationPassword = GetSetting(SettingNames.AuthenticationPassword)
-        Dim e = String.Empty
+        Dim err = String.Empty
 
-        If String.IsNullOrEmpty(departmentName) Then
-            e &= AppendError("Live Support GroupName is not set")
+        If String.IsNullOrEmpty(liveUserGroupKey) Then
+            err &= AppendError("Live Support GroupName is not set")
         End If
 
         If String.IsNullOrEmpty(authenticationPassword) Then
-            e &= AppendError("Authentication password is not set")
+            err &= AppendError("Authentication password is not set")
         End If
 
 
         If String.IsNullOrEmpty(authenticationUserName) Then
-            e &= AppendError("Authentication username is not set")
+            err &= AppendError("Authentication username is not set")
         End If
 
-        lblError.Text = e
+        lblError.Text = err
     End Sub
 
 
@@ -313,7 +313,7 @@ Partial Public Class _Default
         Try
             Dim departments = LiveSupportRepository.GetDepartmentList()
             Dim onlineUsers = GetOnlineUsers(sessionKey)
-            Dim line As OMUser = Nothing
+            Dim onlineUser As OMUser = Nothing
 
             Dim noOfOnlineUser As Integer
             Dim defaultUserKey = String.Empty
@@ -331,13 +331,13 @@ Partial Public Class _Default
                 If department.DepartmentName = departmentName Then
 
                     For Each departmentUser In department.DepartmentUsers
-                        line = Nothing
+                        onlineUser = Nothing
                         If onlineUsers IsNot Nothing Then
                             userKey = departmentUser.UserKey
-                            line = (From u As OMUser In onlineUsers Where u.UserKey = userKey).FirstOrDefault
+                            onlineUser = (From u As OMUser In onlineUsers Where u.UserKey = userKey).FirstOrDefault
                         End If
 
-                        If line IsNot Nothing Then
+                        If onlineUser IsNot Nothing Then
                             noOfOnlineUser += 1
                             AppendLog("Available user " & noOfOnlineUser & " ---> " & departmentUser.UserKey)
                             Exit For

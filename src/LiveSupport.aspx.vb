@@ -9,7 +9,6 @@ Public Class LiveSupport
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Dim ImageFile As String
-        Dim ContentType As String = "image/png"
         Dim bitMap As Bitmap
         Dim ms As MemoryStream
 
@@ -32,7 +31,7 @@ Public Class LiveSupport
     Private Function CheckOnline() As Boolean
         Dim Result As Boolean = False
         Try
-            Dim UserNamePre As String = String.Empty
+            Dim DefaultUserKey As String = String.Empty
             Dim DepartmentList = LiveSupportRepository.GetDepartmentList
             Dim Username = GetSetting("AuthenticationUserName")
             Dim Password = GetSetting("AuthenticationPassword")
@@ -52,21 +51,21 @@ Public Class LiveSupport
             End If
             Dim OnlineUsers = GetOnlineUsers(SessionKey)
             Dim OperatorKey As String = String.Empty
-            Dim IsOnline As Integer
+            Dim OnlineCount As Integer
             Dim LiveOperator As OMUser
-            For Each [Dept] In DepartmentList
-                For Each OnlineUser In Dept.DepartmentUsers
-                    OperatorKey = OnlineUser.UserKey
+            For Each Dept In DepartmentList
+                For Each DeptUser In Dept.DepartmentUsers
+                    OperatorKey = DeptUser.UserKey
                     LiveOperator = (From u In OnlineUsers
                     Where (IIf(u.UserKey Is Nothing, "", u.UserKey) = OperatorKey)).FirstOrDefault()
                     If LiveOperator IsNot Nothing Then
-                        IsOnline = IsOnline + 1
+                        OnlineCount = OnlineCount + 1
                     Else
-                        If String.IsNullOrEmpty(UserNamePre) Then UserNamePre = OnlineUser.UserKey
+                        If String.IsNullOrEmpty(DefaultUserKey) Then DefaultUserKey = DeptUser.UserKey
                     End If
                 Next
             Next
-            If IsOnline > 0 Then Result = True
+            If OnlineCount > 0 Then Result = True
         Catch ex As Exception
             ModCommon.WriteLog(String.Format("*** Error on CheckOnline: {0}", ex.Message))
         End Try

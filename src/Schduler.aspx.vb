@@ -25,7 +25,7 @@ Public Class Schduler
         Dim HaveErrors As Boolean
         Dim Username = GetSetting("AuthenticationUserName")
         Dim Password = GetSetting("AuthenticationPassword")
-        Dim LiveUserKey = GetSetting("LiveUserGroupKey")
+        Dim LiveUserGroupKey = GetSetting("LiveUserGroupKey")
 
         Dim validUser = OM.LSPro.ValidateUser(Username, Password)
         Dim IsAdmin As Boolean = False
@@ -48,17 +48,17 @@ Public Class Schduler
             HaveErrors = True
         End If
         If HaveErrors = False And (validUser IsNot Nothing) Then
-            Dim ExpiredUsers As OM.User() = OM.LSPro.GetAllUsers(validUser.AccessToken)
-            If ExpiredUsers IsNot Nothing Then
-                Dim LiveGroup = OM.LSPro.GetGroup(validUser.AccessToken, LiveUserKey)
-                Dim GroupDepartment As String = String.Empty
+            Dim AllUsers As OM.User() = OM.LSPro.GetAllUsers(validUser.AccessToken)
+            If AllUsers IsNot Nothing Then
+                Dim LiveGroup = OM.LSPro.GetGroup(validUser.AccessToken, LiveUserGroupKey)
+                Dim LiveGroupName As String = String.Empty
                 If LiveGroup IsNot Nothing Then
-                    GroupDepartment = LiveGroup.GroupName
+                    LiveGroupName = LiveGroup.GroupName
                 End If
-                Dim CreateAt As DateTime = DateAdd(DateInterval.Day, -1, Now)
-                Dim rs = (From u As OM.User In ExpiredUsers
-                                Where u.GroupName = GroupDepartment And u.CreatedDate <= CreateAt).ToArray
-                For Each u In rs
+                Dim CreatedBefore As DateTime = DateAdd(DateInterval.Day, -1, Now)
+                Dim ExpiredUsers = (From u As OM.User In AllUsers
+                                Where u.GroupName = LiveGroupName And u.CreatedDate <= CreatedBefore).ToArray
+                For Each u In ExpiredUsers
                     Try
                         OM.LSPro.DeleteUser(validUser.AccessToken, u.UserKey)
                         Dim Sessions = LiveSupportRepository.GetChatSessionList(u.UserKey)

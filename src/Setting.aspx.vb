@@ -6,11 +6,11 @@ Imports System.Text.RegularExpressions
 Partial Public Class Setting_
     Inherits LiveSupportWebPage
 
-    Private _UserName As String = String.Empty
+    Private _UserKey As String = String.Empty
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        _UserName = CStr(Session("LiveSupportUserKey"))
-        If String.IsNullOrEmpty(_UserName) Then
+        _UserKey = CStr(Session("LiveSupportUserKey"))
+        If String.IsNullOrEmpty(_UserKey) Then
             Response.Redirect("Admin.aspx")
             Return
         End If
